@@ -12,6 +12,11 @@ Module SetupConfig
     End Structure
     Public CurrentSetup As SuuStr
 
+    ' The fixed temp folder of the first stage. Where a drive letter is no folder (Mono on Linux),
+    ' ProgramWaTmp under the user's temp folder.
+    Public ReadOnly TempFolder As String = If(Path.DirectorySeparatorChar = "\"c, "C:\ProgramWaTmp\",
+        q_AddYen(Path.Combine(Path.GetTempPath(), "ProgramWaTmp")))
+
 
     Public Function LoadSetupList(ByRef nRetErr As Integer, ByRef qRetErr As String) As Boolean
         Dim bRet As Boolean = False
@@ -58,7 +63,7 @@ Module SetupConfig
         Dim bRet As Boolean = False
         Dim qSavFil As String = ""
 
-        qSavFil = q_AddYen("C:\ProgramWaTmp\") & ListFileName
+        qSavFil = q_AddYen(TempFolder) & ListFileName
         Try
             ' False overwrites any existing list instead of appending.
             Dim sw As StreamWriter = New StreamWriter(

@@ -19,7 +19,7 @@ Module SetupLauncher
             Select Case CurrentSetup.Kind
                 Case "-"
                     ' Runs before the copy below, which writes into this same fixed folder.
-                    Call a_DelTmp("C:\ProgramWaTmp\")
+                    Call a_DelTmp(TempFolder)
 
                     q0Msg = CurrentSetup.qAppNme & "を、アンインストールしてもよろしいですか？"
                     q0Ttl = "■ アンインストール ■"
@@ -55,9 +55,9 @@ Module SetupLauncher
         Dim bRet As Boolean = False
         Dim qMotFil As String = q_AppPth(True) & ExeFileName
         ' This folder must match the one SaveSetupList writes the list into.
-        Dim qSavFil As String = q_AddYen("C:\ProgramWaTmp\") & ExeFileName
+        Dim qSavFil As String = q_AddYen(TempFolder) & ExeFileName
 
-        If Not b_FolMak("C:\ProgramWaTmp\", nRetErr, qRetErr) Then
+        If Not b_FolMak(TempFolder, nRetErr, qRetErr) Then
         Else
             If Not b_FilCpy(True, qMotFil, qSavFil, nRetErr, qRetErr) Then
             Else
