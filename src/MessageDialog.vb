@@ -19,6 +19,9 @@ Class MessageDialog
                     n_MsgBox = 0
             End Select
         End Using
+        ' Takes the closed window off the screen before the caller goes on; Mono leaves it there
+        ' until messages are processed again.
+        Application.DoEvents()
     End Function
 
 
